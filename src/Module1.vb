@@ -1253,7 +1253,7 @@ DrawStarsError:
         ' their previous values, and DrawAlign marks the frame as not aligned.
         If Hit > 1 Then
 
-            Dim mx, my As Double
+            Dim mx, myc As Double
             Dim mx2, my2 As Double
             Dim dx, dy As Double
             Dim mq As Double
@@ -1275,26 +1275,26 @@ DrawStarsError:
 
             m = 0
             mx = 0
-            my = 0
+            myc = 0
             mx2 = 0
             my2 = 0
             For i = 0 To Hit - 1
                 x = ImgStarX(mx1(i), 0)
                 y = ImgStarY(mx1(i), 0)
                 mx += x
-                my += y
+                myc += y
                 mx2 += ImgStarX(my1(i), 1)
                 my2 += ImgStarY(my1(i), 1)
                 m += 1
             Next i
 
             mx = mx / m
-            my = my / m
+            myc = myc / m
             mx2 = mx2 / m
             my2 = my2 / m
 
             ImgPx1(ind) = mx
-            ImgPy1(ind) = my
+            ImgPy1(ind) = myc
             ImgPx2(ind) = mx2
             ImgPy2(ind) = my2
 
@@ -1303,7 +1303,7 @@ DrawStarsError:
             ' below.
             For i = 0 To Hit - 1
                 px(i) = ImgStarX(mx1(i), 0) - mx
-                py(i) = ImgStarY(mx1(i), 0) - my
+                py(i) = ImgStarY(mx1(i), 0) - myc
                 x = ImgStarX(my1(i), 1) - mx2
                 y = ImgStarY(my1(i), 1) - my2
                 a0(i) = Math.Sqrt((x * x) + (y * y))
@@ -1353,7 +1353,7 @@ DrawStarsError:
             ' carry a point of the current frame into the coordinates of the frame it was matched
             ' against.
             px0 = mx - mx2 * Math.Cos(dh) - my2 * Math.Sin(dh)
-            py0 = my + mx2 * Math.Sin(dh) - my2 * Math.Cos(dh)
+            py0 = myc + mx2 * Math.Sin(dh) - my2 * Math.Cos(dh)
 
             ImgPx(ind) = px0
             ImgPy(ind) = py0
@@ -1382,7 +1382,7 @@ FindAlignError:
         Dim dh As Double
         Dim ang As Double
         Dim pimgx(3), pimgy(3) As Double
-        Dim mx, my As Double
+        Dim mx, myc As Double
         Dim m As Double
         Dim n As Double
         Dim x As Double
@@ -1413,7 +1413,7 @@ FindAlignError:
         py0 = 0
 
         mx = 20000
-        my = 20000
+        myc = 20000
         m = -20000
         n = -20000
 
@@ -1465,7 +1465,7 @@ FindAlignError:
                 ' Bounding box of all frames with a 5 pixel margin. It sets FinalW, FinalH and the
                 ' offset that DoFinalImage uses.
                 If pimgx(j) < mx Then mx = pimgx(j) - 5
-                If pimgy(j) < my Then my = pimgy(j) - 5
+                If pimgy(j) < myc Then myc = pimgy(j) - 5
                 If pimgx(j) > m Then m = pimgx(j) + 5
                 If pimgy(j) > n Then n = pimgy(j) + 5
             Next j
@@ -1473,9 +1473,9 @@ FindAlignError:
         Next i
 
         FinalW = m - mx
-        FinalH = n - my
+        FinalH = n - myc
         FinalXmin = mx
-        FinalYmin = my
+        FinalYmin = myc
         If FinalW = 0 Or FinalH = 0 Then Exit Sub
 
         mImg = Form1.PictureBox5
@@ -1493,7 +1493,7 @@ FindAlignError:
         ' The preview scale fits the box into 80% of the picture box, leaving a 10% offset on each
         ' side.
         r = w / (m - mx)
-        If h / (n - my) < r Then r = h / (n - my)
+        If h / (n - myc) < r Then r = h / (n - myc)
         r *= 0.8
 
         p = New Pen(Color.Blue, 1)
@@ -1529,7 +1529,7 @@ FindAlignError:
                 End If
 
                 pimgx(0) = px0 - mx
-                pimgy(0) = py0 - my
+                pimgy(0) = py0 - myc
                 pimgx(1) = pimgx(0) + mimgw * Math.Cos(ang)
                 pimgy(1) = pimgy(0) - mimgw * Math.Sin(ang)
                 pimgx(2) = pimgx(1) + mimgh * Math.Sin(ang)
@@ -1568,7 +1568,7 @@ FindAlignError:
                     For j = 0 To SelectNbr - 1
                         p.Color = Color.LightGreen
                         gr.DrawEllipse(p, CSng(x1 - 2 + (px0 - mx + SelectXS(j, 0, 0) * Math.Cos(ang) + SelectYS(j, 0, 0) * Math.Sin(ang)) * r),
-                                      CSng(y1 - 2 + (py0 - my - SelectXS(j, 0, 0) * Math.Sin(ang) + SelectYS(j, 0, 0) * Math.Cos(ang)) * r), 4, 4)
+                                      CSng(y1 - 2 + (py0 - myc - SelectXS(j, 0, 0) * Math.Sin(ang) + SelectYS(j, 0, 0) * Math.Cos(ang)) * r), 4, 4)
                     Next j
                 End If
 

@@ -426,7 +426,7 @@ Module Module2
 
                             If tagval = 16 Then
 
-                                [sbyte] = System.BitConverter.ToUInt16(bufRead)
+                                [sbyte] = System.BitConverter.ToUInt16(bufRead, 0)
 
                                 ' 16-bit FITS samples are signed, with physical value = raw +
                                 ' BZERO. Reading them unsigned and wrapping above 65535 gives the
@@ -449,7 +449,7 @@ Module Module2
 
                                 ' Float samples are rounded; anything outside 0..65535 becomes 0
                                 ' rather than being clipped.
-                                [sbyte] = Math.Round(System.BitConverter.ToSingle(bufRead))
+                                [sbyte] = Math.Round(System.BitConverter.ToSingle(bufRead, 0))
 
                                 If [sbyte] < 0 Or [sbyte] > 65535 Then
 
@@ -486,7 +486,7 @@ Module Module2
 
                                 If tagval = 16 Then
 
-                                    [sbyte] = System.BitConverter.ToUInt16(bufRead)
+                                    [sbyte] = System.BitConverter.ToUInt16(bufRead, 0)
 
                                     If bgv > 0 Then
 
@@ -502,7 +502,7 @@ Module Module2
 
                                 Else
 
-                                    [sbyte] = Math.Round(System.BitConverter.ToSingle(bufRead))
+                                    [sbyte] = Math.Round(System.BitConverter.ToSingle(bufRead, 0))
 
                                     If [sbyte] < 0 Or [sbyte] > 65535 Then
 
@@ -532,7 +532,7 @@ Module Module2
 
                                 If tagval = 16 Then
 
-                                    [sbyte] = System.BitConverter.ToUInt16(bufRead)
+                                    [sbyte] = System.BitConverter.ToUInt16(bufRead, 0)
 
                                     If bgv > 0 Then
 
@@ -548,7 +548,7 @@ Module Module2
 
                                 Else
 
-                                    [sbyte] = Math.Round(System.BitConverter.ToSingle(bufRead))
+                                    [sbyte] = Math.Round(System.BitConverter.ToSingle(bufRead, 0))
 
                                     If [sbyte] < 0 Or [sbyte] > 65535 Then
 
