@@ -862,10 +862,10 @@ Module Module1
 
 
             ' The threshold comes from the bright end. Bins are summed from 999 downward until
-            ' they hold StarPercent of the candidates, and c is the last bin added. Example: 200
-            ' candidates and StarPercent 0.25 give m = 50. If that count is reached at bin 30, the
+            ' they hold StarPercent percent of the candidates, and c is the last bin added. Example: 200
+            ' candidates and StarPercent 25 give m = 50. If that count is reached at bin 30, the
             ' threshold is 65.5·30 = 1965.
-            m = Int(nImgStar(ind) * StarPercent)
+            m = Int(nImgStar(ind) * StarPercent / 100)
             c = 0
             J = 0
             For I = 999 To 0 Step -1

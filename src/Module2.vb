@@ -1151,7 +1151,17 @@ Module Module2
 
                 bw.Write(bufRead)
 
-                If Not mono Then
+            Next
+
+        Next
+
+        ' FITS keeps the planes one after the other: all of red, then green, then blue.
+
+        If Not mono Then
+
+            For iy = 0 To sy
+
+                For ix = 0 To sx
 
                     fvalw = MergedGreen(ix, iy)
 
@@ -1197,6 +1207,14 @@ Module Module2
 
                     bw.Write(bufRead)
 
+                Next
+
+            Next
+
+            For iy = 0 To sy
+
+                For ix = 0 To sx
+
                     fvalw = MergedBlue(ix, iy)
 
                     If fvalw >= 0 Then
@@ -1241,11 +1259,11 @@ Module Module2
 
                     bw.Write(bufRead)
 
-                End If
+                Next
 
             Next
 
-        Next
+        End If
 
         bw.Close()
         fs.Dispose()
