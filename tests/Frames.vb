@@ -1,4 +1,4 @@
-' Test frames: star fields written as FITS by the tests themselves.
+' Test frames: star fields written as FITS by the tests themselves, and the form as the program shows it.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 Module Frames
 
@@ -53,8 +53,53 @@ Module Frames
         Return img
     End Function
 
+    ''' <summary>
+    ''' Writes StarField as a 16-bit FITS frame of 400×300 and gives its path.
+    ''' </summary>
+    Function Frame(name As String, dx As Double, dy As Double, th As Double, Optional seed As Integer = 7) As String
+        Dim f = TempFile(name & ".fit")
+        WriteFitsFile(f, StarField(400, 300, dx, dy, th, seed))
+        Return f
+    End Function
+
     Function TempFile(name As String) As String
         Return Path.Combine(Path.GetTempPath(), "samosa-" & name)
+    End Function
+
+    ''' <summary>
+    ''' A new default instance of Form1, shown and loaded as at start with the given command line
+    ''' (the test host's own arguments are set aside), with no run in progress.
+    ''' </summary>
+    Function Shown(ParamArray args() As String) As Form1
+        GetType(ApplicationServices.ConsoleApplicationBase).GetProperty("InternalCommandLine", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(My.Application, New ObjectModel.ReadOnlyCollection(Of String)(args))
+        etat = 0
+        My.Forms.Form1 = Nothing
+        Dim f = My.Forms.Form1
+        f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    ''' <summary>
+    ''' Lists the frames in the settings panel with the run's options and confirms them with Ok.
+    ''' </summary>
+    Sub Configure(f As Form1, files() As String, stackMode As Integer, Optional genAlign As Boolean = False, Optional pause As Boolean = False, Optional binning As Boolean = False)
+        f.ListBox1.Items.Clear()
+        f.ListBox1.Items.AddRange(files)
+        f.ComboBox3.SelectedIndex = stackMode
+        f.CheckBox1.Checked = binning
+        f.CheckBox4.Checked = pause
+        f.CheckBox5.Checked = genAlign
+        f.Button5.PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' The shift and the rotation in degrees that Label3 shows for the last pair aligned.
+    ''' </summary>
+    Function Found(f As Form1) As Double()
+        Dim m = Text.RegularExpressions.Regex.Match(f.Label3.Text, "dx=(\S+) dy=(\S+)\s+Rotation (\S+)°")
+        Assert.True(m.Success, f.Label3.Text)
+        Return {Cnumber(m.Groups(1).Value), Cnumber(m.Groups(2).Value), Cnumber(m.Groups(3).Value)}
     End Function
 
 End Module
