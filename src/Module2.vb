@@ -998,7 +998,8 @@ Module Module2
             If clip Then
 
                 Clipboard.Clear()
-                Clipboard.SetImage(bmp)
+                ' A copy: the clipboard keeps the image it is given, and bmp is disposed below.
+                Clipboard.SetImage(New Bitmap(bmp))
 
             Else
 
