@@ -34,7 +34,7 @@ Module Frames
     ''' rotation that FindAlign reports.
     ''' </summary>
     Function StarField(w As Integer, h As Integer, dx As Double, dy As Double, th As Double, Optional seed As Integer = 7) As Double(,,)
-        Dim sky As New Random(seed), noise As New Random(), img(w - 1, h - 1, 0) As Double
+        Dim sky As New Random(seed), noise As New Random(CInt(dx * 1000 + dy)), img(w - 1, h - 1, 0) As Double
         Dim c = Math.Cos(th / 180 * Math.PI), s = Math.Sin(th / 180 * Math.PI)
         For y = 0 To h - 1
             For x = 0 To w - 1
