@@ -1247,6 +1247,7 @@ DrawStarsError:
         End If
 
         s &= vbCrLf & Hit & " étoiles sélectionnées" & vbCrLf
+        Form1.Label3.Text = s
         Application.DoEvents()
 
         ' At least two pairs are needed to fit a rotation. Otherwise ImgPx, ImgPy and ImgTh keep
@@ -1547,17 +1548,6 @@ FindAlignError:
 
                 DrawBox(gr, pimgx, pimgy, x1, y1, r, p)
 
-                If i = ind Then
-                    s &= HiMax & "/" & ind - 1
-                    ' In chained mode any missing link marks the run as failed, and etat 2 stops
-                    ' Generate.
-                    If StackMode = 0 And HiMax < ind - 1 Then
-                        etat = 2
-                        s &= " Échec"
-                    End If
-                    Form1.Label3.Text = s
-                End If
-
                 If StackMode = 0 Then
                     m = ind - 1
                 Else
@@ -1572,6 +1562,17 @@ FindAlignError:
                     Next j
                 End If
 
+            End If
+
+            If i = ind Then
+                s &= HiMax & "/" & ind - 1
+                ' In chained mode any missing link marks the run as failed, and etat 2 stops
+                ' Generate.
+                If StackMode = 0 And HiMax < ind - 1 Then
+                    etat = 2
+                    s &= " Échec"
+                End If
+                Form1.Label3.Text = s
             End If
 
         Next i
