@@ -239,17 +239,17 @@ Public Class Form1
         If sfd.ShowDialog = DialogResult.OK Then
             Dim sfile As String = sfd.FileName
             ' The format is chosen by the first of ".tif", ".jp" or ".fit" found anywhere in the
-            ' path, in that order.
-            If InStr(sfile, ".tif") Then
+            ' path, in that order, ignoring case.
+            If InStr(LCase(sfile), ".tif") Then
                 WriteTif(sfile)
                 Exit Sub
             End If
-            If InStr(sfile, ".jp") Then
+            If InStr(LCase(sfile), ".jp") Then
                 ' The scroll bar value is divided by 100. For example, 150 is passed as 1.5.
                 SaveImg(sfile, 1, HScrollBar3.Value / 100, False)
                 Exit Sub
             End If
-            If InStr(sfile, ".fit") Then
+            If InStr(LCase(sfile), ".fit") Then
                 WriteFits(sfile)
                 Exit Sub
             End If
@@ -260,7 +260,7 @@ Public Class Form1
         Dim fd As OpenFileDialog = New OpenFileDialog()
         fd.DefaultExt = "txt"
         fd.FileName = ""
-        fd.InitialDirectory = Application.ExecutablePath
+        fd.InitialDirectory = Application.StartupPath
         fd.Filter = "Fichier de Projet (.txt)|*.txt"
         fd.Title = "Choisir un projet"
         fd.Multiselect = False

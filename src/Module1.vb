@@ -235,6 +235,7 @@ Module Module1
                 p = RedPlane(i, j)
                 v1 = 0
                 n1 = 0
+                Array.Clear(dx, 0, 4)
                 ' Replacements go to nR first, so a corrected pixel does not change the neighbour
                 ' means of pixels still to be tested. A 0 in nR means keep the original. nR is
                 ' reused for all three planes.
@@ -271,6 +272,7 @@ Module Module1
                 p = GreenPlane(i, j)
                 v1 = 0
                 n1 = 0
+                Array.Clear(dx, 0, 4)
                 nR(i, j) = 0
                 If p > 0 Then
                     If i > 0 Then dx(0) = GreenPlane(i - 1, j)
@@ -303,6 +305,7 @@ Module Module1
                 p = BluePlane(i, j)
                 v1 = 0
                 n1 = 0
+                Array.Clear(dx, 0, 4)
                 nR(i, j) = 0
                 If p > 0 Then
                     If i > 0 Then dx(0) = BluePlane(i - 1, j)
@@ -348,8 +351,8 @@ Module Module1
         End If
 
         d1 = ImgFile(ifile)
-        ' Any name containing "tif" is read as TIFF, all others as FITS.
-        If InStr(LCase(d1), "tif") > 0 Then
+        ' Any name whose extension contains "tif" is read as TIFF, all others as FITS.
+        If InStr(LCase(Path.GetExtension(d1)), "tif") > 0 Then
             ok = ReadTif(d1)
         Else
             ok = ReadFit(d1)
@@ -727,13 +730,12 @@ Module Module1
             Application.DoEvents()
 
             c = UBound(ImgStarX)
-            ' Cell size k starts at 16 and grows until w·h/k² cells drop under the 999 limit of
-            ' ImgStarX, so one candidate per cell fits. Example: 1600×1200 needs k = 44, since
-            ' 1,920,000/1936 ≈ 992.
+            ' Cell size k starts at 16 and grows until the ⌈w/k⌉·⌈h/k⌉ cells of the grid drop
+            ' under the 999 limit of ImgStarX, so one candidate per cell fits. Example: 1600×1200
+            ' needs k = 45, since 36 × 27 = 972.
             For k = 16 To c - 1
-                m = imgW(ind)
-                m = m * imgH(ind)
-                m = m / (k ^ 2)
+                m = Math.Ceiling(imgW(ind) / k)
+                m = m * Math.Ceiling(imgH(ind) / k)
                 If m < c Then Exit For
             Next k
 

@@ -50,6 +50,8 @@ Module Module2
 
             Dim fs As FileStream = New FileStream(file, FileMode.Open, FileAccess.Read)
             Dim br As BinaryReader = New BinaryReader(fs)
+            ' The file is closed even when a read fails.
+            Try
 
             fs.Seek(0, SeekOrigin.Begin)
 
@@ -163,12 +165,12 @@ Module Module2
                 Next
 
                 'generate pic-data
-                If sy > 0 And sx > 0 And sa = 1 And bits > 0 AndAlso 8 + CLng(sx) * sy * If(bits = 3, 6, 2) <= fs.Length Then
+                If sy > 0 And sx > 0 And sa = 1 And bits > 0 AndAlso ss + CLng(sx) * sy * If(bits = 3, 6, 2) <= fs.Length Then
 
                     ' Getting here needs positive width and height, Compression 1 and at least
-                    ' width × height × 2 (mono) or × 6 (RGB) bytes plus the 8-byte header, e.g.
-                    ' 4000 × 3000 × 6 + 8 = 72,000,008; CLng keeps the product from overflowing
-                    ' Integer.
+                    ' width × height × 2 (mono) or × 6 (RGB) bytes after the strip offset, e.g.
+                    ' 4000 × 3000 × 6 + 8 = 72,000,008 for data at offset 8; CLng keeps the product
+                    ' from overflowing Integer.
                     dr = True
 
                     sv = bits
@@ -219,9 +221,9 @@ Module Module2
                     ReDim GreenPlane(sa, tagval)
                     ReDim BluePlane(sa, tagval)
 
-                    ' Pixel data is taken from offset 8, directly after the header, where WriteTif
-                    ' places it.
-                    fs.Seek(8, SeekOrigin.Begin)
+                    ' Pixel data is taken from the first strip offset; WriteTif places it at 8,
+                    ' directly after the header.
+                    fs.Seek(ss, SeekOrigin.Begin)
                     For iy = 0 To tagval
 
                         For ix = 0 To sa
@@ -259,8 +261,10 @@ Module Module2
 
             End If
 
-            br.Close()
-            fs.Dispose()
+            Finally
+                br.Close()
+                fs.Dispose()
+            End Try
         End If
 
         Return dr
@@ -286,6 +290,8 @@ Module Module2
 
                 Dim fs As FileStream = New FileStream(file, FileMode.Open, FileAccess.Read)
                 Dim br As BinaryReader = New BinaryReader(fs)
+                ' The file is closed even when a read fails.
+                Try
 
                 ' Cards are read in whole blocks of 36 × 80 = 2880 bytes, and the block holding
                 ' END is finished before leaving, so the stream stands at the first data byte when
@@ -301,7 +307,8 @@ Module Module2
 
                         If UBound(spx) > 0 Then
 
-                            recval = Cnumber(spx(1))
+                            ' The value ends where the card's comment starts at '/'.
+                            recval = Cnumber(Split(spx(1), "/")(0))
 
                         Else
 
@@ -447,15 +454,17 @@ Module Module2
 
                             Else
 
-                                ' Float samples are rounded; anything outside 0..65535 becomes 0
-                                ' rather than being clipped.
-                                [sbyte] = Math.Round(System.BitConverter.ToSingle(bufRead, 0))
+                                ' Float samples are rounded; NaN and anything outside 0..65535
+                                ' become 0 rather than being clipped.
+                                recval = Math.Round(System.BitConverter.ToSingle(bufRead, 0))
 
-                                If [sbyte] < 0 Or [sbyte] > 65535 Then
+                                If Not (recval >= 0 And recval <= 65535) Then
 
-                                    [sbyte] = 0
+                                    recval = 0
 
                                 End If
+
+                                [sbyte] = recval
 
                             End If
 
@@ -502,13 +511,15 @@ Module Module2
 
                                 Else
 
-                                    [sbyte] = Math.Round(System.BitConverter.ToSingle(bufRead, 0))
+                                    recval = Math.Round(System.BitConverter.ToSingle(bufRead, 0))
 
-                                    If [sbyte] < 0 Or [sbyte] > 65535 Then
+                                    If Not (recval >= 0 And recval <= 65535) Then
 
-                                        [sbyte] = 0
+                                        recval = 0
 
                                     End If
+
+                                    [sbyte] = recval
 
                                 End If
 
@@ -548,13 +559,15 @@ Module Module2
 
                                 Else
 
-                                    [sbyte] = Math.Round(System.BitConverter.ToSingle(bufRead, 0))
+                                    recval = Math.Round(System.BitConverter.ToSingle(bufRead, 0))
 
-                                    If [sbyte] < 0 Or [sbyte] > 65535 Then
+                                    If Not (recval >= 0 And recval <= 65535) Then
 
-                                        [sbyte] = 0
+                                        recval = 0
 
                                     End If
+
+                                    [sbyte] = recval
 
                                 End If
 
@@ -590,8 +603,10 @@ Module Module2
 
                 End If
 
-                br.Close()
-                fs.Dispose()
+                Finally
+                    br.Close()
+                    fs.Dispose()
+                End Try
 
             End If
         End If
@@ -660,7 +675,7 @@ Module Module2
                 ' Negative values fall through to writing sv, two zero bytes.
                 If fvalw >= 0 Then
 
-                    If fvalw > 63535 Then
+                    If fvalw > 65535 Then
 
                         fvalw = 65535
 
@@ -697,7 +712,7 @@ Module Module2
 
                     If fvalw >= 0 Then
 
-                        If fvalw > 63535 Then
+                        If fvalw > 65535 Then
 
                             fvalw = 65535
 
@@ -731,7 +746,7 @@ Module Module2
 
                     If fvalw >= 0 Then
 
-                        If fvalw > 63535 Then
+                        If fvalw > 65535 Then
 
                             fvalw = 65535
 
@@ -928,10 +943,10 @@ Module Module2
         sx = UBound(MergedRed, 1)
         sy = UBound(MergedRed, 2)
 
-        ' sx and sy are upper bounds (size - 1); e.g. width 4000 at zoom 0.25 gives 3999 × 0.25 →
-        ' 999 columns.
-        ndx = Int(sx * zoom)
-        ndy = Int(sy * zoom)
+        ' sx and sy are upper bounds (size - 1); e.g. width 4000 at zoom 0.25 gives 4000 × 0.25 →
+        ' 1000 columns.
+        ndx = Int((sx + 1) * zoom)
+        ndy = Int((sy + 1) * zoom)
 
         ' mul sets the stretch: black point = average × (1 - mul) - 500, span = average + (65535 -
         ' average) × mul, mapped onto 0..255. Example, average 2000 and mul 0.1: black 1300, span
@@ -1076,8 +1091,8 @@ Module Module2
 
         fithd(6) = "BSCALE  =                  1.0"
         fithd(7) = "BZERO   =                32768"
-        fithd(8) = "BACKGRND = 65535"
-        fithd(9) = "RANGE = 0"
+        fithd(8) = "BACKGRND= 65535"
+        fithd(9) = "RANGE   = 0"
         fithd(10) = "END"
 
         ' Cards past index 10 are unset and have length 0, so they come out as 80 spaces and fill
@@ -1110,7 +1125,7 @@ Module Module2
 
                 If fvalw >= 0 Then
 
-                    If fvalw > 63535 Then
+                    If fvalw > 65535 Then
 
                         fvalw = 65535
 
@@ -1169,7 +1184,7 @@ Module Module2
 
                     If fvalw >= 0 Then
 
-                        If fvalw > 63535 Then
+                        If fvalw > 65535 Then
 
                             fvalw = 65535
 
@@ -1220,7 +1235,7 @@ Module Module2
 
                     If fvalw >= 0 Then
 
-                        If fvalw > 63535 Then
+                        If fvalw > 65535 Then
 
                             fvalw = 65535
 

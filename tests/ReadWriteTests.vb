@@ -6,13 +6,36 @@ Public Class ReadWriteTests
         Dim img(9, 7, 0) As Double
         img(0, 0, 0) = 0 : img(3, 2, 0) = 1234 : img(9, 7, 0) = 65535
         For Each float In {False, True}
+            ' A blank float sample reads as 0.
+            img(1, 0, 0) = If(float, Double.NaN, 0)
             Dim f = TempFile("read.fit")
             WriteFitsFile(f, img, float)
             Assert.True(ReadFit(f))
             Assert.Equal({9, 7}, {UBound(RedPlane, 1), UBound(RedPlane, 2)})
-            Assert.Equal({0, 1234, 65535}, {CInt(RedPlane(0, 0)), CInt(RedPlane(3, 2)), CInt(GreenPlane(9, 7))})
+            Assert.Equal({0, 0, 1234, 65535}, {CInt(RedPlane(0, 0)), CInt(RedPlane(1, 0)), CInt(RedPlane(3, 2)), CInt(GreenPlane(9, 7))})
             Assert.True(mono)
         Next
+    End Sub
+
+    <Fact>
+    Sub ReadTifTakesThePixelsFromTheStripOffset()
+        Shown()
+        ' A 3×2 mono TIFF whose directory comes first, at offset 8, and its pixels after it at 86.
+        Dim f = TempFile("strip.tif"), tags = {{256, 3, 3}, {257, 3, 2}, {258, 3, 16}, {259, 3, 1}, {273, 4, 86}, {277, 3, 1}}
+        Using bw As New BinaryWriter(File.Create(f))
+            bw.Write(Text.Encoding.ASCII.GetBytes("II*" & vbNullChar))
+            bw.Write(8)
+            bw.Write(CShort(6))
+            For i = 0 To 5
+                bw.Write(CShort(tags(i, 0))) : bw.Write(CShort(tags(i, 1))) : bw.Write(1) : bw.Write(tags(i, 2))
+            Next
+            bw.Write(0)
+            For v = 1 To 6
+                bw.Write(CShort(v * 100))
+            Next
+        End Using
+        Assert.True(ReadTif(f))
+        Assert.Equal({100, 300, 600}, {CInt(RedPlane(0, 0)), CInt(RedPlane(2, 0)), CInt(RedPlane(2, 1))})
     End Sub
 
     ''' <summary>
@@ -24,7 +47,7 @@ Public Class ReadWriteTests
             For x = 0 To 29
                 MergedRed(x, y) = x * 1000 + y
                 MergedGreen(x, y) = If(isMono, MergedRed(x, y), 30000 + x)
-                MergedBlue(x, y) = If(isMono, MergedRed(x, y), 60000 - y * 7)
+                MergedBlue(x, y) = If(isMono, MergedRed(x, y), 65535 - y * 7)
             Next
         Next
         mono = isMono
@@ -50,14 +73,35 @@ Public Class ReadWriteTests
     End Sub
 
     <Fact>
+    Sub EnregistrerSavesByTheTypedExtensionInAnyCase()
+        Dim f = Shown(), saved = TempFile("SAVED.TIF")
+        Mosaic(False)
+        f.GroupBox5.Visible = True
+        File.Delete(saved)
+        ' The save dialog gets the name as soon as it shows.
+        Using t As New Timer With {.Interval = 50}
+            AddHandler t.Tick, Sub()
+                                   For Each o As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       If o Is f Then Continue For
+                                       o.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = saved
+                                       o.Controls.OfType(Of Button).First(Function(c) c.Text = "Save").PerformClick()
+                                   Next
+                               End Sub
+            t.Start()
+            f.Button11.PerformClick()
+        End Using
+        Assert.True(ReadTif(saved))
+        Assert.Equal(MergedBlue(3, 4), BluePlane(3, 4))
+    End Sub
+
+    <Fact>
     Sub SavedJpgHasTheMosaicSize()
         Shown()
         Mosaic(False)
         Dim f = TempFile("saved.jpg")
         SaveImg(f, 1, 0.5)
         Using img = Image.FromFile(f)
-            ' SaveImg takes the upper bounds as its size.
-            Assert.Equal(New Size(29, 19), img.Size)
+            Assert.Equal(New Size(30, 20), img.Size)
         End Using
     End Sub
 

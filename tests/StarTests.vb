@@ -28,6 +28,22 @@ Public Class StarTests
     End Sub
 
     <Fact>
+    Sub ANoisyFrameGivesOneCandidateACellAtMost()
+        Dim f = Shown(), img(499, 499, 0) As Double, r As New Random(3), file = TempFile("noise.fit")
+        ' Every cell of the 16-pixel grid, 32 × 32 of them, holds a peak well above its mean.
+        For y = 0 To 499
+            For x = 0 To 499
+                img(x, y, 0) = 1000 + r.Next(10000)
+            Next
+        Next
+        WriteFitsFile(file, img)
+        Configure(f, {file}, 1)
+        etat = 1
+        Assert.True(LoadPic(1, 0))
+        etat = 0
+    End Sub
+
+    <Fact>
     Sub StarPercentKeepsTheBrightestShare()
         Dim f = Shown(), file = Frame("stars", 0, 0, 0), found As New List(Of Integer)
         For Each pct In {"100", "50"}
