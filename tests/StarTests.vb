@@ -25,19 +25,15 @@ Public Class StarTests
             Next
         Next
         Assert.True(red > 8)
-    End Sub
-
-    <Fact>
-    Sub ANoisyFrameGivesOneCandidateACellAtMost()
-        Dim f = Shown(), img(499, 499, 0) As Double, r As New Random(3), file = TempFile("noise.fit")
-        ' Every cell of the 16-pixel grid, 32 × 32 of them, holds a peak well above its mean.
+        ' A noisy frame of 500×500 under the same name: each of the 32 × 32 cells of the 16-pixel
+        ' grid holds a peak well above its mean, and each candidate still finds its place.
+        Dim r As New Random(3), noise(499, 499, 0) As Double
         For y = 0 To 499
             For x = 0 To 499
-                img(x, y, 0) = 1000 + r.Next(10000)
+                noise(x, y, 0) = 1000 + r.Next(10000)
             Next
         Next
-        WriteFitsFile(file, img)
-        Configure(f, {file}, 1)
+        WriteFitsFile(file, noise)
         etat = 1
         Assert.True(LoadPic(1, 0))
         etat = 0
