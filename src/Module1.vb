@@ -798,7 +798,7 @@ Module Module1
                     End If
                 Next i
                 Application.DoEvents()
-                If etat <> 1 Then GoTo DrawStarsError
+                If etat <> 1 Then GoTo GetStarsError
 
             Next j
 
@@ -895,7 +895,7 @@ Module Module1
 
         End With
 
-DrawStarsError:
+GetStarsError:
 
     End Sub
 
