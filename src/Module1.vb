@@ -1266,13 +1266,13 @@ GetStarsError:
             Dim px2, py2 As Double
             Dim mth As Double
 
-            Dim a0() As Double
-            Dim A1A() As Double
+            Dim curLen() As Double
+            Dim curAng() As Double
             Dim px() As Double
             Dim py() As Double
 
-            ReDim a0(Hit - 1)
-            ReDim A1A(Hit - 1)
+            ReDim curLen(Hit - 1)
+            ReDim curAng(Hit - 1)
             ReDim px(Hit - 1)
             ReDim py(Hit - 1)
 
@@ -1309,8 +1309,8 @@ GetStarsError:
                 py(i) = ImgStarY(mx1(i), 0) - myc
                 x = ImgStarX(my1(i), 1) - mx2
                 y = ImgStarY(my1(i), 1) - my2
-                a0(i) = Math.Sqrt((x * x) + (y * y))
-                A1A(i) = Math.Atan2(y, x)
+                curLen(i) = Math.Sqrt((x * x) + (y * y))
+                curAng(i) = Math.Atan2(y, x)
             Next i
 
             ds = Math.PI
@@ -1330,7 +1330,7 @@ GetStarsError:
                     m = 0
 
                     For i = 0 To Hit - 1
-                        v += Math.Sqrt((a0(i) * Math.Cos(A1A(i) - mth) - px(i)) ^ 2 + (a0(i) * Math.Sin(A1A(i) - mth) - py(i)) ^ 2)
+                        v += Math.Sqrt((curLen(i) * Math.Cos(curAng(i) - mth) - px(i)) ^ 2 + (curLen(i) * Math.Sin(curAng(i) - mth) - py(i)) ^ 2)
                         m += 1
                     Next i
 
