@@ -79,9 +79,9 @@ Module Module1
     ''' <summary>
     ''' Per-pixel weight sums for the merged averages.
     ''' </summary>
-    Private m3Rn(,) As Single
-    Private m3Gn(,) As Single
-    Private m3Bn(,) As Single
+    Private MergedRedWeight(,) As Single
+    Private MergedGreenWeight(,) As Single
+    Private MergedBlueWeight(,) As Single
     Public RedPlane(,) As UInt16
     Public GreenPlane(,) As UInt16
     Public BluePlane(,) As UInt16
@@ -1792,17 +1792,17 @@ FindAlignError:
                             ' empty borders do not darken the average.
                             If v > 0 Then
                                 MergedRed(sx, sy) += v * p
-                                m3Rn(sx, sy) += p
+                                MergedRedWeight(sx, sy) += p
                             End If
                             v = GreenPlane(i, j)
                             If v > 0 Then
                                 MergedGreen(sx, sy) += v * p
-                                m3Gn(sx, sy) += p
+                                MergedGreenWeight(sx, sy) += p
                             End If
                             v = BluePlane(i, j)
                             If v > 0 Then
                                 MergedBlue(sx, sy) += v * p
-                                m3Bn(sx, sy) += p
+                                MergedBlueWeight(sx, sy) += p
                             End If
 
                         End If
@@ -1940,9 +1940,9 @@ GenerateError:
         ReDim MergedRed(w, h)
         ReDim MergedGreen(w, h)
         ReDim MergedBlue(w, h)
-        ReDim m3Rn(w, h)
-        ReDim m3Gn(w, h)
-        ReDim m3Bn(w, h)
+        ReDim MergedRedWeight(w, h)
+        ReDim MergedGreenWeight(w, h)
+        ReDim MergedBlueWeight(w, h)
 
         Dim i As Integer
         Dim j As Integer
@@ -2020,7 +2020,7 @@ GenerateError:
         ' of FinalAvg, which DrawFinal uses as its reference level.
         For y = 0 To CInt(h)
             For x = 0 To CInt(w)
-                n = m3Rn(x, y)
+                n = MergedRedWeight(x, y)
                 r = MergedRed(x, y)
                 If n > 0 Then
                     r = r / n
@@ -2028,7 +2028,7 @@ GenerateError:
                     FinalAvgR += r
                     nr += 1
                 End If
-                n = m3Gn(x, y)
+                n = MergedGreenWeight(x, y)
                 g = MergedGreen(x, y)
                 If n > 0 Then
                     g = g / n
@@ -2036,7 +2036,7 @@ GenerateError:
                     FinalAvgG += g
                     ng += 1
                 End If
-                n = m3Bn(x, y)
+                n = MergedBlueWeight(x, y)
                 b = MergedBlue(x, y)
                 If n > 0 Then
                     b = b / n
@@ -2053,9 +2053,9 @@ GenerateError:
         If nb > 0 Then FinalAvgB = FinalAvgB / nb
 
         ' The weight sums are only needed for this division.
-        ReDim m3Rn(0, 0)
-        ReDim m3Gn(0, 0)
-        ReDim m3Bn(0, 0)
+        ReDim MergedRedWeight(0, 0)
+        ReDim MergedGreenWeight(0, 0)
+        ReDim MergedBlueWeight(0, 0)
 
         DrawFinal()
 
