@@ -1394,7 +1394,7 @@ FindAlignError:
         Dim x1, y1 As Double
         Dim r As Double
         Dim p As Pen
-        Dim HiMax As Integer
+        Dim nAligned As Integer
         Dim bmp As Bitmap
         Dim s As String
         Dim gr As Graphics
@@ -1505,7 +1505,7 @@ FindAlignError:
 
         ang = dh
 
-        HiMax = 0
+        nAligned = 0
 
         px0 = 0
         py0 = 0
@@ -1515,7 +1515,7 @@ FindAlignError:
             mimgw = AimgW(i)
             mimgh = AimgH(i)
             If i = 1 Or ImgOk(i) Then
-                If ImgOk(i) Then HiMax += 1
+                If ImgOk(i) Then nAligned += 1
 
                 If StackMode = 0 Then
 
@@ -1567,10 +1567,10 @@ FindAlignError:
             End If
 
             If i = ind Then
-                s &= HiMax & "/" & ind - 1
+                s &= nAligned & "/" & ind - 1
                 ' In chained mode any missing link marks the run as failed, and etat 2 stops
                 ' Generate.
-                If StackMode = 0 And HiMax < ind - 1 Then
+                If StackMode = 0 And nAligned < ind - 1 Then
                     etat = 2
                     s &= " Échec"
                 End If
